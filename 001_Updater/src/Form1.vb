@@ -1,0 +1,137 @@
+Public Class Form1
+    Dim FirstRun As Boolean = True
+    Dim AccessToOpen As Boolean = False
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ErrorLog.LogInit()
+        FirstRun = False
+        currentVersion = GetCurrentVersion("ЕГАИС.exe")
+        CheckUpdate()
+        Me.Text = "Бесплатная программа для работы с УТМ ЕГАИС"
+
+        ReadSettingsIni()
+        ' An empty Quiet means no snooze has been stored.
+        If Not Quiet = "" Then
+            ' Parse uses the current culture, like the ToString calls in the snooze handlers, so a
+            ' stored date reads back only under the same regional settings; text it cannot parse
+            ' throws here.
+            Dim DateQ As DateTime = DateTime.Parse(Quiet)
+            If DateTime.Now > DateQ Then
+                ' If either version is Nothing, neither the balloon nor Close runs.
+                If currentVersion IsNot Nothing And lastVersion IsNot Nothing Then
+                    With NotifyIcon1
+                        .Text = "Бесплатная программа для работы с УТМ ЕГАИС"
+                        .BalloonTipIcon = ToolTipIcon.Info
+                        .BalloonTipTitle = "Бесплатная программа для работы с УТМ ЕГАИС"
+                        .BalloonTipText = "Вышло новое обновление программы: " & lastVersion.ToString & vbNewLine & "Нажмите здесь перехода на страницу проекта"
+                        .Icon = Me.Icon
+                        ' The icon stays hidden until the check below finds a newer release.
+                        .Visible = False
+                    End With
+                    Label1.Text = "Новая версия: " & lastVersion.ToString
+                    Label2.Text = "Установленная версия: " & currentVersion.ToString
+                    If lastVersion > currentVersion Then
+                        Label3.Text = "Что нового: " & vbNewLine & lastVersionDesription
+                        NotifyIcon1.Visible = True
+                        ' The timeout is in milliseconds: 60000 is 60 s.
+                        NotifyIcon1.ShowBalloonTip(60000)
+                    Else
+                        Me.Close()
+                    End If
+                End If
+            Else
+                Me.Close()
+            End If
+        Else
+            If currentVersion IsNot Nothing And lastVersion IsNot Nothing Then
+                With NotifyIcon1
+                    .Text = "Бесплатная программа для работы с УТМ ЕГАИС"
+                    .BalloonTipIcon = ToolTipIcon.Info
+                    .BalloonTipTitle = "Бесплатная программа для работы с УТМ ЕГАИС"
+                    .BalloonTipText = "Вышло новое обновление программы: " & lastVersion.ToString & vbNewLine & "Нажмите здесь перехода на страницу проекта"
+                    .Icon = Me.Icon
+                    .Visible = False
+                End With
+                Label1.Text = "Новая версия: " & lastVersion.ToString
+                Label2.Text = "Установленная версия: " & currentVersion.ToString
+                If lastVersion > currentVersion Then
+                    Label3.Text = "Что нового: " & vbNewLine & lastVersionDesription
+                    NotifyIcon1.Visible = True
+                    NotifyIcon1.ShowBalloonTip(60000)
+                Else
+                    Me.Close()
+                End If
+            End If
+        End If
+
+
+    End Sub
+
+    Private Sub NotifyIcon1_BalloonTipClicked(sender As System.Object, e As System.EventArgs) Handles NotifyIcon1.BalloonTipClicked
+        Process.Start("http://www.egais-tools.example/razrabotki/egais/besplatnaya-programma-dlya-raboty-s-utm-egais")
+        Me.Close()
+    End Sub
+
+    Private Sub ВыходToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ВыходToolStripMenuItem.Click
+        Me.Close()
+    End Sub
+
+    Private Sub ОткрытьToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ОткрытьToolStripMenuItem.Click
+        Process.Start("http://www.egais-tools.example/razrabotki/egais/besplatnaya-programma-dlya-raboty-s-utm-egais")
+    End Sub
+
+    Private Sub ПерейтиНаСаToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ПерейтиНаСаToolStripMenuItem.Click
+        Process.Start("http://www.egais-tools.example/razrabotki/egais/besplatnaya-programma-dlya-raboty-s-utm-egais")
+        Me.Close()
+    End Sub
+
+    Private Sub NotifyIcon1_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles NotifyIcon1.MouseClick
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            AccessToOpen = True
+        Else
+            AccessToOpen = False
+        End If
+    End Sub
+
+    Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        ' Disposing the icon removes it from the tray at once instead of leaving it until the
+        ' pointer passes over it.
+        NotifyIcon1.Dispose()
+
+    End Sub
+
+    Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+        ' Sets the outer size to Label3's right and bottom edges. With Label3 at (12,70) and 52x19
+        ' that gives 64x89, growing with the release notes.
+        Me.Width = Label3.Width + Label3.Left
+        Me.Height = Label3.Height + Label3.Location.Y
+    End Sub
+
+    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
+        Process.Start("http://www.egais-tools.example/razrabotki/egais/besplatnaya-programma-dlya-raboty-s-utm-egais")
+        Me.Close()
+    End Sub
+
+    Private Sub ДеньToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ДеньToolStripMenuItem.Click
+        ' Stores now plus one day. Chosen at 10:00 Monday, Load shows the reminder again only
+        ' after 10:00 Tuesday. Quiet is read once in Load, so this run is unaffected.
+        WriteIni(Configfile, "Updater", "Quiet", DateTime.Now.AddDays(1).ToString)
+
+    End Sub
+
+    Private Sub ДняToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ДняToolStripMenuItem.Click
+        WriteIni(Configfile, "Updater", "Quiet", DateTime.Now.AddDays(3).ToString)
+    End Sub
+
+    Private Sub НаНеделюToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles НаНеделюToolStripMenuItem1.Click
+        WriteIni(Configfile, "Updater", "Quiet", DateTime.Now.AddDays(7).ToString)
+    End Sub
+
+    Private Sub НавсегдаToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles НавсегдаToolStripMenuItem1.Click
+        ' DateTime.Now is never later than DateTime.MaxValue, so the reminder never returns while
+        ' this value is stored.
+        WriteIni(Configfile, "Updater", "Quiet", DateTime.MaxValue.ToString)
+    End Sub
+
+    Private Sub NotifyIcon1_BalloonTipClosed(sender As System.Object, e As System.EventArgs) Handles NotifyIcon1.BalloonTipClosed
+    End Sub
+End Class

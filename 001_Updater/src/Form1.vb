@@ -111,22 +111,26 @@ Public Class Form1
         Me.Close()
     End Sub
 
-    Private Sub ДеньToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ДеньToolStripMenuItem.Click
+    Private Sub Button2_Click(sender As System.Object, e As System.EventArgs) Handles Button2.Click
+        ContextMenuStrip2.Show(Button2, New System.Drawing.Point(0, Button2.Height))
+    End Sub
+
+    Private Sub ДеньToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ДеньToolStripMenuItem.Click, НаДеньToolStripMenuItem.Click
         ' Stores now plus one day. Chosen at 10:00 Monday, Load shows the reminder again only
         ' after 10:00 Tuesday. Quiet is read once in Load, so this run is unaffected.
         WriteIni(Configfile, "Updater", "Quiet", DateTime.Now.AddDays(1).ToString)
 
     End Sub
 
-    Private Sub ДняToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ДняToolStripMenuItem.Click
+    Private Sub ДняToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ДняToolStripMenuItem.Click, На3ДняToolStripMenuItem.Click
         WriteIni(Configfile, "Updater", "Quiet", DateTime.Now.AddDays(3).ToString)
     End Sub
 
-    Private Sub НаНеделюToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles НаНеделюToolStripMenuItem1.Click
+    Private Sub НаНеделюToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles НаНеделюToolStripMenuItem1.Click, НаНеделюToolStripMenuItem.Click
         WriteIni(Configfile, "Updater", "Quiet", DateTime.Now.AddDays(7).ToString)
     End Sub
 
-    Private Sub НавсегдаToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles НавсегдаToolStripMenuItem1.Click
+    Private Sub НавсегдаToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles НавсегдаToolStripMenuItem1.Click, НавсегдаToolStripMenuItem.Click
         ' DateTime.Now is never later than DateTime.MaxValue, so the reminder never returns while
         ' this value is stored.
         WriteIni(Configfile, "Updater", "Quiet", DateTime.MaxValue.ToString)

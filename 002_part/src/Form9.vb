@@ -12,7 +12,7 @@ Public Class Form9
     Private Sub Form9_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Me.Text = "Накладная " & GetWayBill_Name(LoadedTTNForAdvancedView) & " от " & GetWayBill_Provider(LoadedTTNForAdvancedView) & " (" & Date.Parse(GetWayBill_Date(LoadedTTNForAdvancedView)).ToLongDateString & ") на сумму " & GetWayBill_Summ(LoadedTTNForAdvancedView) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol.ToString
-            Dim TransitInfo_file As String = Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
+            Dim TransitInfo_file As String = Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
             If FileIO.FileSystem.FileExists(TransitInfo_file) Then
                 Dim TransitInfo = New System.Xml.XmlDocument
                 Try
@@ -34,10 +34,10 @@ Public Class Form9
                 SetStateOperationsButtons(False)
                 SetStatus(OperationAct & " " & CDate(OperationActDate).ToLongDateString & " " & CDate(OperationActDate).ToLongTimeString)
             End If
-            WaitAnswerWayBillAct_GUID_txt = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & ".txt"
-            WaitAnswer_Operation_file = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & "_Operation.txt"
-            WaitAnswer_Repeal_file = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & "_Repeal.txt"
-            TTN_ID = GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId")
+            WaitAnswerWayBillAct_GUID_txt = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & ".txt"
+            WaitAnswer_Operation_file = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & "_Operation.txt"
+            WaitAnswer_Repeal_file = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & "_Repeal.txt"
+            TTN_ID = GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId")
             LoadWayBill()
             LoadAmc()
             If LVamc.Items.Count = 0 Then SplitContainer1.Panel2Collapsed = True
@@ -324,16 +324,16 @@ Public Class Form9
                     Dim WaybillAccept As String = ""
                     Dim Version As String = GetWayBill_Version(LoadedTTNForAdvancedView)
                     If Version = "WayBill" Then
-                        WaybillAccept = WayBillAct(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAccept = WayBillAct(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
                     If Version = "WayBill_v2" Then
-                        WaybillAccept = WayBillAct_v2(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAccept = WayBillAct_v2(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
                     If Version = "WayBill_v3" Then
-                        WaybillAccept = WayBillAct_v3(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAccept = WayBillAct_v3(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
                     If Version = "WayBill_v4" Then
-                        WaybillAccept = WayBillAct_v4(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAccept = WayBillAct_v4(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
                     If WaybillAccept = "" Or Mid(WaybillAccept, 1, 5) = "error" Then
                         MsgBox(WaybillAccept)
@@ -363,7 +363,7 @@ Public Class Form9
     End Sub
     Private Sub WriteTransitInfo(ByVal state As String)
         Dim xmlDoc As New XmlDocument
-        Dim TransitInfo_file As String = Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
+        Dim TransitInfo_file As String = Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
         If FileIO.FileSystem.FileExists(TransitInfo_file) Then
             xmlDoc.Load(TransitInfo_file)
             For Each WayBillTransit As Xml.XmlElement In xmlDoc.GetElementsByTagName("WayBillTransit")
@@ -487,7 +487,7 @@ Public Class Form9
                                     TmrAnswer.Enabled = False
                                     SetStateOperationsButtons(True)
                                     ButtonNoWait.Enabled = False
-                                    Dim TransitInfo_file As String = Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
+                                    Dim TransitInfo_file As String = Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
                                     If FileIO.FileSystem.FileExists(TransitInfo_file) Then FileIO.FileSystem.DeleteFile(TransitInfo_file)
                                     If FileIO.FileSystem.FileExists(WaitAnswer_Repeal_file) Then FileIO.FileSystem.DeleteFile(WaitAnswer_Repeal_file)
                                     NoWaitAnswer()
@@ -560,16 +560,16 @@ Public Class Form9
                     Dim WaybillAccept As String = ""
                     Dim Version As String = GetWayBill_Version(LoadedTTNForAdvancedView)
                     If Version = "WayBill" Then
-                        WaybillAccept = WayBillAct(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAccept = WayBillAct(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
                     If Version = "WayBill_v2" Then
-                        WaybillAccept = WayBillAct_v2(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAccept = WayBillAct_v2(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
                     If Version = "WayBill_v3" Then
-                        WaybillAccept = WayBillAct_v3(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAccept = WayBillAct_v3(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
                     If Version = "WayBill_v4" Then
-                        WaybillAccept = WayBillAct_v4(LocalHost, GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAccept = WayBillAct_v4(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
                     If WaybillAccept = "" Or Mid(WaybillAccept, 1, 5) = "error" Then
                         MsgBox("Отправка акта не удалась: " & WaybillAccept)
@@ -606,7 +606,7 @@ Public Class Form9
 
                 If MsgBox("Вы действительно хотите ОТМЕНИТЬ ПРОВЕДЕНИЕ накладной?", Style, "Внимание!") = MsgBoxResult.Yes Then
                     SetStatus("Обработка запроса...")
-                    Dim TTN_ID = GetAtrib_Single(Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId")
+                    Dim TTN_ID = GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId")
                     Dim WaybillAccept As String = RequestRepealWB(LocalHost, TTN_ID)
                     If WaybillAccept = "" Or Mid(WaybillAccept, 1, 5) = "error" Then
                         TmrAnswer.Stop()
@@ -651,7 +651,7 @@ Public Class Form9
     End Sub
     Private sortColumn As Integer = -1
     Private Sub LV_ColumnClick(ByVal sender As Object, _
-ByVal e As ColumnClickEventArgs)
+ByVal e As ColumnClickEventArgs) Handles LV.ColumnClick
 
         If e.Column <> sortColumn Then
             ' Set the sort column to the new column.
@@ -756,6 +756,49 @@ ByVal e As ColumnClickEventArgs)
 
     End Sub
 
+    Public Sub saveFreeOffice(ByVal FileName As String)
+        saveFreeOfficeList(FileName, LV, False)
+    End Sub
+    Public Sub saveMarksFreeOffice(ByVal FileName As String)
+        saveFreeOfficeList(FileName, LVamc, True)
+    End Sub
+    ''' <summary>
+    ''' The OpenOffice/LibreOffice twin of saveExcelFile and saveMarksExcelFile: the list's header
+    ''' row in bold and its rows (each row of marks followed by its group's name, the F2RegId) in
+    ''' the first sheet of a new Calc document, stored as .ods at FileName.
+    ''' </summary>
+    Private Sub saveFreeOfficeList(ByVal FileName As String, ByVal List As ListView, ByVal WithGroup As Boolean)
+        Dim ServiceManager As Object = CreateObject("com.sun.star.ServiceManager")
+        Dim Desktop As Object = ServiceManager.createInstance("com.sun.star.frame.Desktop")
+        Dim Document As Object = Desktop.loadComponentFromURL("private:factory/scalc", "_blank", 0, New Object() {MakePropertyValue(ServiceManager, "Hidden", True)})
+        Dim Sheet As Object = Document.getSheets().getByIndex(0)
+        Dim Header As New List(Of String)
+        For Each Column As ColumnHeader In List.Columns
+            Header.Add(Column.Text)
+        Next
+        If WithGroup Then Header.Add("F2RegId")
+        For i As Integer = 0 To Header.Count - 1 Step 1
+            Sheet.getCellByPosition(i, 0).setString(Header(i))
+            Sheet.getCellByPosition(i, 0).CharWeight = 150
+        Next
+        For item As Integer = 1 To List.Items.Count Step 1
+            Application.DoEvents()
+            SetStatus("Выгрузка в " & FileName & " - " & item & " из " & List.Items.Count)
+            Dim Row As ListViewItem = List.Items(item - 1)
+            For i As Integer = 0 To Row.SubItems.Count - 1 Step 1
+                Sheet.getCellByPosition(i, item).setString(Row.SubItems(i).Text)
+            Next
+            If WithGroup Then Sheet.getCellByPosition(Row.SubItems.Count, item).setString(Row.Group.Name)
+        Next
+        Try
+            Document.storeToURL(New Uri(FileName).AbsoluteUri, New Object() {MakePropertyValue(ServiceManager, "FilterName", "calc8")})
+        Catch ex As Exception
+            ErrorLogWrite(ex)
+            SetStatus("")
+        End Try
+        Document.close(True)
+    End Sub
+
     Private Sub MicrosoftOfficeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MicrosoftOfficeToolStripMenuItem.Click
         Try
             If GetExcelVersion() <> "" Then
@@ -816,7 +859,7 @@ ByVal e As ColumnClickEventArgs)
             SetStateOperationsButtons(True)
             NoWaitAnswer()
             SetStatus()
-            Dim TransitInfo_file As String = Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
+            Dim TransitInfo_file As String = Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
             If FileIO.FileSystem.FileExists(TransitInfo_file) Then FileIO.FileSystem.DeleteFile(TransitInfo_file)
             If FileIO.FileSystem.FileExists(WaitAnswer_Repeal_file) Then FileIO.FileSystem.DeleteFile(WaitAnswer_Repeal_file)
         End If

@@ -12,6 +12,7 @@ Public Class FormWriteOffBeer
         ' The designer title is kept as the base that SetStatus appends status text to.
         msg_norm = Me.Text
         FormBPath = PathCon("db\Archived FormB\" & RSA & "\") & FormBForAdvancedView & ".xml"
+        LoadFormB()
 
         ComboBox1.Items.Add("Пересортица")
         ComboBox1.Items.Add("Недостача")
@@ -50,6 +51,60 @@ Public Class FormWriteOffBeer
         tooltip.IsBalloon = True
         tooltip.SetToolTip(LV, "Двойной клик для изменения")
 
+    End Sub
+
+    ''' <summary>
+    ''' Lists the positions of the справка Б document at FormBPath: each element holding a Product
+    ''' and a Quantity is a row, read by LocalName as Form9.LoadWayBill reads. The справка Б is the
+    ''' position's F2RegId (or InformF2RegId), else FormBForAdvancedView; the sale price starts at "0".
+    ''' </summary>
+    Private Sub LoadFormB()
+        Try
+            LV.Clear()
+            With LV
+                .View = View.Details
+                .CheckBoxes = True
+                .FullRowSelect = True
+                .Columns.Add("№", 30)
+                .Columns.Add("Наименование", 400)
+                .Columns.Add("Алкокод", 150)
+                .Columns.Add("Объём", 70)
+                .Columns.Add("Количество", 100)
+                .Columns.Add("Справка Б", 150)
+                .Columns.Add("Цена продажи", 100)
+            End With
+            If Not FileIO.FileSystem.FileExists(FormBPath) Then Exit Sub
+            Dim xmlDoc As New Xml.XmlDocument
+            xmlDoc.Load(FormBPath)
+            For Each Position As Xml.XmlElement In xmlDoc.SelectNodes("//*[*[local-name()='Product'] and *[local-name()='Quantity']]")
+                Dim Name As String = ""
+                Dim AlcCode As String = ""
+                Dim Capacity As String = ""
+                Dim Quantity As String = ""
+                Dim F2RegId As String = FormBForAdvancedView
+                For Each ChildNode As Xml.XmlNode In Position.ChildNodes
+                    If ChildNode.LocalName = "Quantity" Then Quantity = ChildNode.InnerText
+                    If ChildNode.LocalName = "Product" Then
+                        For Each ChildChildNode As Xml.XmlNode In ChildNode
+                            If ChildChildNode.LocalName = "FullName" Then Name = ChildChildNode.InnerText
+                            If ChildChildNode.LocalName = "AlcCode" Then AlcCode = ChildChildNode.InnerText
+                            If ChildChildNode.LocalName = "Capacity" Then Capacity = ChildChildNode.InnerText
+                        Next
+                    End If
+                Next
+                Dim RegId As Xml.XmlNode = Position.SelectSingleNode(".//*[local-name()='F2RegId' or local-name()='InformF2RegId']")
+                If RegId IsNot Nothing Then F2RegId = RegId.InnerText
+                Dim item As ListViewItem = LV.Items.Add(LV.Items.Count + 1)
+                item.SubItems.Add(Name)
+                item.SubItems.Add(AlcCode)
+                item.SubItems.Add(Capacity)
+                item.SubItems.Add(Quantity)
+                item.SubItems.Add(F2RegId)
+                item.SubItems.Add("0")
+            Next
+        Catch ex As Exception
+            ErrorLogWrite(ex)
+        End Try
     End Sub
 
     Private Sub FormWriteOffBeer_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed

@@ -7,16 +7,21 @@ Imports System.Reflection
 ''' and dialogs of the test's own process) and waits while their timers run.
 ''' </summary>
 Module Ui
-    ''' <summary>Runs Action; each modal window it opens is passed to Reply, which answers it. Returns the texts shown.</summary>
+    ''' <summary>
+    ''' Runs Action; each modal window it opens is passed once to Reply, which answers it: with the
+    ''' result it returns, or itself (returning None). Returns the texts shown.
+    ''' </summary>
     Public Function Answering(ByVal Reply As Func(Of Form, DialogResult), ByVal Action As Action) As List(Of String)
         Dim Shown As New List(Of String)
+        Dim Answered As New HashSet(Of Form)
         Dim Timer As New Timer With {.Interval = 100}
         AddHandler Timer.Tick, Sub()
                                    For Each Window As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not Window.Modal OrElse Window.DialogResult <> DialogResult.None Then Continue For
+                                       If Not Window.Modal OrElse Not Answered.Add(Window) Then Continue For
                                        Dim Text As FieldInfo = Window.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                        Shown.Add(If(Text Is Nothing, Window.Text, CStr(Text.GetValue(Window))))
-                                       Window.DialogResult = Reply(Window)
+                                       Dim Result As DialogResult = Reply(Window)
+                                       If Result <> DialogResult.None Then Window.DialogResult = Result
                                    Next
                                End Sub
         Timer.Start()

@@ -9,7 +9,7 @@ Public Class Form2
         LV.Columns.Add("Справка Б", 250)
         Dim Folder As String = PathCon("db\Archived FormB\" & RSA)
         If Not FileIO.FileSystem.DirectoryExists(Folder) Then Exit Sub
-        For Each File As String In FileIO.FileSystem.GetFiles(Folder, FileIO.SearchOption.SearchTopLevelOnly, "*.xml")
+        For Each File As String In IO.Directory.GetFiles(Folder, "*.xml")
             LV.Items.Add(IO.Path.GetFileNameWithoutExtension(File))
         Next
     End Sub

@@ -11,7 +11,7 @@ Public Class Form6
         LV.Columns.Add("Файл", 250)
         Dim Folder As String = PathCon("db\Archived TTN\" & RSA)
         If Not FileIO.FileSystem.DirectoryExists(Folder) Then Exit Sub
-        For Each File As String In FileIO.FileSystem.GetFiles(Folder, FileIO.SearchOption.SearchTopLevelOnly, "*.xml")
+        For Each File As String In IO.Directory.GetFiles(Folder, "*.xml")
             Dim Name As String = IO.Path.GetFileName(File)
             If Name.StartsWith("WaitAnswer_") Or Name.EndsWith("-FormBRegInfo.xml") Or Name.EndsWith("-TransitInfo.xml") Then Continue For
             Try

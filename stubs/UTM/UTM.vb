@@ -76,7 +76,7 @@ Module UTM
         If Part Is Nothing Then Return Answer("error", "Нет файла в поле xml_file")
         Dim Document As New XmlDocument
         Try
-            Document.LoadXml(Part.Substring(Part.IndexOf(vbCrLf & vbCrLf) + 4).Trim())
+            Document.LoadXml(Part.Substring(Part.IndexOf(vbCrLf & vbCrLf) + 4).Trim().TrimStart(ChrW(&HFEFF)))
         Catch ex As XmlException
             Return Answer("error", "Документ не разобран: " & ex.Message)
         End Try

@@ -47,6 +47,10 @@ Module Egais
         Return Forms.Form9
     End Function
 
+    Public Sub WriteTransitInfo(ByVal Waybill As String, ByVal Act As String)
+        File.WriteAllText(Path.Combine(TTN, Waybill & "-TransitInfo.xml"), "<?xml version=""1.0"" encoding=""UTF-8""?><WayBillTransit><Act>" & Act & "</Act><ActDate>01.12.2026 10:00:00</ActDate></WayBillTransit>")
+    End Sub
+
     Public Function Title(ByVal Number As String, ByVal Provider As String, ByVal Day As String, ByVal Sum As String) As String
         Return "Накладная " & Number & " от " & Provider & " (" & Date.Parse(Day).ToLongDateString & ") на сумму " & Sum & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
     End Function

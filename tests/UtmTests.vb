@@ -56,7 +56,7 @@ Public Class UtmTests
     <Fact>
     Public Sub RepealOfAnAcceptedWaybillWaitsForTheSupplier()
         Prepare()
-        File.WriteAllText(Path.Combine(TTN, "TTN-0000001-TransitInfo.xml"), "<?xml version=""1.0"" encoding=""UTF-8""?><WayBillTransit><Act>Принята</Act><ActDate>01.12.2026 10:00:00</ActDate></WayBillTransit>")
+        WriteTransitInfo("TTN-0000001", "Принята")
         Dim View As Form9 = OpenWaybill("TTN-0000001.xml")
         Answering(DialogResult.Yes, Sub() View.ButtonRepeal.PerformClick())
         Assert.EndsWith("Ожидание отмены проведения накладной...", View.Text)

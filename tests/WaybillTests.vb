@@ -47,7 +47,7 @@ Public Class WaybillTests
     <Fact>
     Public Sub TransitInfoShowsTheActAndLocksTheOperations()
         Prepare()
-        File.WriteAllText(Path.Combine(TTN, "TTN-0000001-TransitInfo.xml"), "<?xml version=""1.0"" encoding=""UTF-8""?><WayBillTransit><Act>Принята</Act><ActDate>01.12.2026 10:00:00</ActDate></WayBillTransit>")
+        WriteTransitInfo("TTN-0000001", "Принята")
         Dim View As Form9 = OpenWaybill("TTN-0000001.xml")
         Assert.Contains("  -  Принята " & New Date(2026, 12, 1).ToLongDateString, View.Text)
         Assert.False(View.Button1.Enabled Or View.Button2.Enabled Or View.Button3.Enabled)

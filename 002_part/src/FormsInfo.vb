@@ -9,26 +9,28 @@ Public Class Form11
     End Sub
 End Class
 
-Public Class FormDivisive
+''' <summary>A form Form9 hides itself for: the waybill comes back when it closes.</summary>
+Public Class FormFromWaybill
     Inherits System.Windows.Forms.Form
 
-    Public Sub New()
-        Me.Text = "Акт расхождений"
-    End Sub
-
-    Private Sub FormDivisive_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        MyBase.OnFormClosed(e)
         Form9.Show()
     End Sub
 End Class
 
+Public Class FormDivisive
+    Inherits FormFromWaybill
+
+    Public Sub New()
+        Me.Text = "Акт расхождений"
+    End Sub
+End Class
+
 Public Class FormVozvrat
-    Inherits System.Windows.Forms.Form
+    Inherits FormFromWaybill
 
     Public Sub New()
         Me.Text = "Возврат поставщику"
-    End Sub
-
-    Private Sub FormVozvrat_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        Form9.Show()
     End Sub
 End Class

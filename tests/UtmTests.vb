@@ -118,7 +118,7 @@ Public Class UtmTests
 
         Answering(DialogResult.Yes, Sub() WriteOff.Button1.PerformClick())
         Dim Act As String = File.ReadAllText(Path.Combine(Folder, "request_files", "ActWriteOff_v3_beer.xml"))
-        For Each Part As String In {">030000000001</FSRAR_ID>", "<ActNumber>42</ActNumber>", "<TypeWriteOff>Порча</TypeWriteOff>", "<Quantity>3.0000</Quantity>", "<SumSale>256.5</SumSale>", ">FB-000000000000013</F2RegId>"}
+        For Each Part As String In {">030000000001</FSRAR_ID>", "<ActNumber>42</ActNumber>", "<TypeWriteOff>Порча</TypeWriteOff>", "<ActDate>" & Date.Today.ToString("yyyy-MM-dd") & "</ActDate>", "<Quantity>3.0000</Quantity>", "<SumSale>256.5</SumSale>", ">FB-000000000000013</F2RegId>"}
             Assert.Contains(Part, Act)
         Next
         Assert.Equal(Act, File.ReadAllText(Path.Combine(Folder, "db", "Archived Write-off", "ActWriteOff_v3-1.xml")))

@@ -1,10 +1,11 @@
 Imports Updater
 
-''' <summary>Updater.exe: the update check at start, the snooze and the exit.</summary>
+''' <summary>Updater.exe: the update check at start, the snooze, the download page and the exit.</summary>
 Public Class UpdaterTests
     Implements IDisposable
 
     Private ReadOnly Home As String = Environment.CurrentDirectory
+    Private ReadOnly Opened As String = Path.Combine(Path.GetTempPath(), "opened-" & Guid.NewGuid.ToString & ".txt")
 
     Public Sub New()
         Module1.lastVersion = Nothing
@@ -12,7 +13,16 @@ Public Class UpdaterTests
         Module1.lastVersionDesription = ""
         Module1.Quiet = ""
         WriteConfig("")
+        ' A browser of the test's own, found as xdg-open: it notes the page it is given.
+        Dim Bin As String = Path.Combine(Path.GetTempPath(), "browser-" & Guid.NewGuid.ToString)
+        Directory.CreateDirectory(Bin)
+        File.WriteAllText(Path.Combine(Bin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > " & Opened & vbLf)
+        System.Diagnostics.Process.Start("chmod", "+x " & Path.Combine(Bin, "xdg-open")).WaitForExit()
+        ' Mono looks a program up in the process's own environment, not in its managed copy.
+        setenv("PATH", Bin & ":" & Environment.GetEnvironmentVariable("PATH"), 1)
     End Sub
+
+    Private Declare Function setenv Lib "libc" (ByVal Name As String, ByVal Value As String, ByVal Overwrite As Integer) As Integer
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.CurrentDirectory = Home
@@ -94,6 +104,24 @@ Public Class UpdaterTests
             Assert.True(Window.NotifyIcon1.Visible)
             Window.Close()
         End If
+    End Sub
+
+    <Fact>
+    Public Sub DownloadPageOpensAndClosesButForOpen()
+        Dim Items As New Dictionary(Of Action(Of Form1), Boolean) From {
+            {Sub(w) Raise(w.NotifyIcon1, "BalloonTipClicked", EventArgs.Empty), True},
+            {Sub(w) w.ОткрытьToolStripMenuItem.PerformClick(), False},
+            {Sub(w) w.ПерейтиНаСаToolStripMenuItem.PerformClick(), True},
+            {Sub(w) w.Button1.PerformClick(), True}}
+        For Each Item In Items
+            File.Delete(Opened)
+            Dim Window As Form1 = Start()
+            Item.Key.Invoke(Window)
+            Assert.True(WaitFor(Function() File.Exists(Opened) AndAlso File.ReadAllText(Opened) <> ""))
+            Assert.Equal("http://www.egais-tools.example/razrabotki/egais/besplatnaya-programma-dlya-raboty-s-utm-egais", File.ReadAllText(Opened).Trim())
+            Assert.Equal(Item.Value, Window.IsDisposed)
+            Window.Close()
+        Next
     End Sub
 
     <Fact>

@@ -64,7 +64,6 @@ Public Class UtmTests
         Assert.True(WaitFor(Function() View.Text.EndsWith("Ожидание распроведения от поставщика...")))
         Assert.Contains("отменено", AwaitAnswer(View).Single())
         Assert.Equal("", TransitInfo("TTN-0000001"))
-        Console.WriteLine(String.Join("|", Directory.GetFiles(TTN, "WaitAnswer_*").Select(Function(f) Path.GetFileName(f) & "=" & File.ReadAllText(f))))
         Assert.Empty(Directory.GetFiles(TTN, "WaitAnswer_*"))
         Assert.True(View.Button1.Enabled And View.Button2.Enabled And View.Button3.Enabled)
     End Sub

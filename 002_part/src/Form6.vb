@@ -15,11 +15,9 @@ Public Class Form6
             Dim Name As String = IO.Path.GetFileName(File)
             If Name.StartsWith("WaitAnswer_") Or Name.EndsWith("-FormBRegInfo.xml") Or Name.EndsWith("-TransitInfo.xml") Then Continue For
             Try
-                Dim Item As ListViewItem = LV.Items.Add(GetWayBill_Name(File))
-                Item.SubItems.Add(GetWayBill_Date(File))
-                Item.SubItems.Add(GetWayBill_Provider(File))
-                Item.SubItems.Add(Name)
+                Dim Item As New ListViewItem({GetWayBill_Name(File), GetWayBill_Date(File), GetWayBill_Provider(File), Name})
                 Item.Tag = File
+                LV.Items.Add(Item)
             Catch ex As Exception
                 ErrorLogWrite(ex)
             End Try

@@ -21,6 +21,12 @@ Module Egais
         Assert.Equal(Not Online, OfflineMode)
     End Sub
 
+    ''' <summary>The program's start before its main window: My.MyApplication's settings, applied as its Run applies them.</summary>
+    Public Sub StartUp()
+        Dim Start As New Global.ЕГАИС.My.MyApplication
+        Start.GetType.GetMethod("OnInitialize", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Start, {New ObjectModel.ReadOnlyCollection(Of String)({"/nosplash"})})
+    End Sub
+
     Public Sub CloseAll()
         For Each Window As Form In Application.OpenForms.Cast(Of Form).ToList()
             Window.Dispose()

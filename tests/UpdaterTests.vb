@@ -30,8 +30,9 @@ Public Class UpdaterTests
 
     Private Function Start() As Form1
         Dim Window As New Form1
-        ' A Close in Load disposes the window before Mono's Show has made it: that is the program closing by itself.
-        Record.Exception(Sub() Window.Show())
+        ' The program closes by itself once Load has returned: Show throws nothing, and the window is
+        ' disposed once its messages have run.
+        Assert.Null(Record.Exception(Sub() Window.Show()))
         Application.DoEvents()
         Return Window
     End Function

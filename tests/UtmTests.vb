@@ -22,6 +22,7 @@ Public Class UtmTests
     <Theory>
     <InlineData("TTN-0000001", "Button1", "IsAccept>Accepted", "Ожидание акта подтверждения накладной...", "Принята", "подтверждена")>
     <InlineData("TTN-0000002", "Button3", "IsAccept>Rejected", "Ожидание акта отказа накладной...", "Отказана", "отказана")>
+    <InlineData("TTN-0000003", "Button1", "IsAccept>Accepted", "Ожидание акта подтверждения накладной...", "Принята", "подтверждена")>
     Public Sub ActIsSentAndItsTicketsEndTheWait(ByVal Waybill As String, ByVal Button As String, ByVal Act As String, ByVal Waiting As String, ByVal State As String, ByVal Comment As String)
         Prepare()
         Dim View As Form9 = OpenWaybill(Waybill & ".xml")

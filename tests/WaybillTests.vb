@@ -16,12 +16,13 @@ Public Class WaybillTests
         Forms.Form2.ButtonTTN.PerformClick()
         Assert.False(Forms.Form2.Visible)
         Assert.True(Forms.Form6.Visible)
-        Assert.Equal({"TTN-0000001.xml", "TTN-0000002.xml"}, Forms.Form6.LV.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(3).Text).OrderBy(Function(s) s))
+        Assert.Equal({"TTN-0000001.xml", "TTN-0000002.xml", "TTN-0000003.xml"}, Forms.Form6.LV.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(3).Text).OrderBy(Function(s) s))
     End Sub
 
     <Fact>
     Public Sub WaybillOpensWithItsPositionsAndMarks()
         Prepare()
+        StartUp()
         Dim View As Form9 = OpenWaybill("TTN-0000001.xml")
         Assert.False(Forms.Form6.Visible)
         Assert.Equal(Title("А-17", "ООО Поставщик", "2026-12-01", "1901"), View.Text)
@@ -34,6 +35,8 @@ Public Class WaybillTests
                      View.LV.Items(1).SubItems.Cast(Of ListViewItem.ListViewSubItem).Skip(11).Select(Function(s) s.Text))
         Assert.Equal({"FB-000000000000011", "FB-000000000000011", "FB-000000000000012"}, View.LVamc.Items.Cast(Of ListViewItem).Select(Function(i) i.Group.Name))
         Assert.Equal("22N00000000000000000000003", View.LVamc.Items(2).SubItems(1).Text)
+        ' Each справка Б's header stands over its marks.
+        Assert.True(View.LVamc.Items(2).Bounds.Top > View.LVamc.Items(1).Bounds.Bottom)
         Assert.False(View.SplitContainer1.Panel2Collapsed)
 
         View.Close()
@@ -57,10 +60,23 @@ Public Class WaybillTests
     Public Sub ColumnClickSortsAndASecondClickReverses()
         Prepare()
         Dim View As Form9 = OpenWaybill("TTN-0000001.xml")
-        Raise(View.LV, "ColumnClick", New ColumnClickEventArgs(4))
-        Assert.Equal({"2", "1"}, View.LV.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
-        Raise(View.LV, "ColumnClick", New ColumnClickEventArgs(4))
-        Assert.Equal({"1", "2"}, View.LV.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        ' Сумма: 701 ₽ before 1200 ₽ as numbers; Производитель: ABL before ЛВЗ as text.
+        For Each Column As Integer In {4, 11}
+            Dim Ascending As String() = If(Column = 4, {"1", "2"}, {"2", "1"})
+            Raise(View.LV, "ColumnClick", New ColumnClickEventArgs(Column))
+            Assert.Equal(Ascending, View.LV.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+            Raise(View.LV, "ColumnClick", New ColumnClickEventArgs(Column))
+            Assert.Equal(Ascending.Reverse(), View.LV.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub NumbersCompareAsNumbersWithEitherDecimalMarkAndTheRestAsText()
+        Dim Symbol As String = " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
+        Dim Cells As String() = {"3000" & Symbol, "FB-1", "1951,2" & Symbol, "650.40" & Symbol, "359,6" & Symbol}
+        Dim Rows As ListViewItem() = Cells.Select(Function(c) New ListViewItem(c)).ToArray()
+        Array.Sort(Rows, New ListViewItemComparer(0, SortOrder.Descending))
+        Assert.Equal({"FB-1", "3000" & Symbol, "1951,2" & Symbol, "650.40" & Symbol, "359,6" & Symbol}, Rows.Select(Function(r) r.Text))
     End Sub
 
     <Fact>

@@ -35,11 +35,11 @@ Public Class Form1
                         ' The timeout is in milliseconds: 60000 is 60 s.
                         NotifyIcon1.ShowBalloonTip(60000)
                     Else
-                        Me.Close()
+                        Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
                     End If
                 End If
             Else
-                Me.Close()
+                Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             End If
         Else
             If currentVersion IsNot Nothing And lastVersion IsNot Nothing Then
@@ -58,7 +58,7 @@ Public Class Form1
                     NotifyIcon1.Visible = True
                     NotifyIcon1.ShowBalloonTip(60000)
                 Else
-                    Me.Close()
+                    Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
                 End If
             End If
         End If

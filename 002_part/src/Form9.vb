@@ -415,7 +415,7 @@ Public Class Form9
                         Check_Content = urls.Item(i).InnerText
                         If Get_XMLType(Check_Content) = "ns:Ticket" Then
                             ticket_DocType = GetAtrib_Single(Check_Content, "tc:DocType")
-                            If ticket_DocType.ToUpper.Contains("WAYBILLACT_V") Then
+                            If ticket_DocType.ToUpper.Contains("WAYBILLACT") Then
                                 ticket_Conclusion = GetAtrib_Single(Check_Content, "tc:Conclusion")
                                 ticket_Comments = GetAtrib_Single(Check_Content, "tc:Comments")
                             End If

@@ -30,6 +30,8 @@ Public Class ExportTests
             Assert.Equal(View.LV.Items(1).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text), Lines(2).Split(vbTab))
         End If
         Assert.StartsWith(Title & "  -  Выгрузка в " & Saved, View.Text)
+        ' A file that can't be written reaches the menu's caller as an error, not as a finished export.
+        Assert.ThrowsAny(Of IOException)(Sub() CallByName(View, Export, CallType.Method, Path.Combine(Saved, "x.xlsx")))
     End Sub
 
     <Fact>

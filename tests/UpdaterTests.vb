@@ -63,13 +63,16 @@ Public Class UpdaterTests
         Assert.True(Window.IsDisposed)
     End Sub
 
-    <Fact>
-    Public Sub MissingExeShowsNoReminderAndLogsTheError()
+    <Theory>
+    <InlineData("")>
+    <InlineData("[Updater]" & vbLf & "Quiet=01.12.2026 10:00:00" & vbLf)>
+    Public Sub MissingExeShowsNoReminderLogsTheErrorAndCloses(ByVal Config As String)
+        WriteConfig(Config)
         File.WriteAllText(ErrorLog.ErrorLogFile, "")
         Dim Window As Form1 = StartWith(Nothing)
         Assert.False(Window.NotifyIcon1.Visible)
         Assert.Contains("GetCurrentVersion", File.ReadAllText(ErrorLog.ErrorLogFile))
-        Window.Close()
+        Assert.True(Window.IsDisposed)
     End Sub
 
     <Fact>

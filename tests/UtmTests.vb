@@ -143,4 +143,27 @@ Public Class UtmTests
         Assert.False(File.Exists(WaitOff))
         Assert.Equal("Списать с остатков", WriteOff.Button1.Text)
     End Sub
+
+    <Fact>
+    Public Sub UnreachableUtmShowsItsErrorWithThePollingPausedAndThenResumes()
+        Prepare()
+        File.WriteAllText(Path.Combine(TTN, "WaitAnswer_TTN-0000001.txt"), Guid.NewGuid.ToString)
+        File.WriteAllText(Path.Combine(GlobalRSAFolder, "WaitOff.txt"), Guid.NewGuid.ToString)
+        FormBForAdvancedView = "FB-000000000000013"
+        LocalHost = "http://localhost:9"
+        ' Each form polls at once on opening; while its error box is up, its timer must not open more.
+        Dim Opens As New Dictionary(Of Func(Of Timer), Action) From {
+            {Function() Forms.Form9.TmrAnswer, Sub() OpenWaybill("TTN-0000001.xml")},
+            {Function() Forms.FormWriteOffBeer.TmrAnswer, Sub() Forms.FormWriteOffBeer.Show()}}
+        For Each Open In Opens
+            Dim Polling As New List(Of Boolean)
+            Dim Shown As List(Of String) = Answering(Function(w)
+                                                         Polling.Add(Open.Key.Invoke().Enabled)
+                                                         Return DialogResult.OK
+                                                     End Function, Open.Value)
+            Assert.Contains("Connection refused", Shown.Single())
+            Assert.Equal({False}, Polling)
+            Assert.True(Open.Key.Invoke().Enabled)
+        Next
+    End Sub
 End Class

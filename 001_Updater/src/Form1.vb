@@ -13,10 +13,11 @@ Public Class Form1
         If Not Quiet = "" Then
             ' Parse uses the current culture, like the ToString calls in the snooze handlers, so a
             ' stored date reads back only under the same regional settings; text it cannot parse
-            ' throws here.
-            Dim DateQ As DateTime = DateTime.Parse(Quiet)
+            ' reads as DateTime.MinValue, a snooze that has passed.
+            Dim DateQ As DateTime
+            DateTime.TryParse(Quiet, DateQ)
             If DateTime.Now > DateQ Then
-                ' If either version is Nothing, neither the balloon nor Close runs.
+                ' If either version is Nothing, there is nothing to show and the form closes.
                 If currentVersion IsNot Nothing And lastVersion IsNot Nothing Then
                     With NotifyIcon1
                         .Text = "Бесплатная программа для работы с УТМ ЕГАИС"
@@ -37,6 +38,8 @@ Public Class Form1
                     Else
                         Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
                     End If
+                Else
+                    Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
                 End If
             Else
                 Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
@@ -60,6 +63,8 @@ Public Class Form1
                 Else
                     Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
                 End If
+            Else
+                Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             End If
         End If
 
@@ -100,10 +105,9 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        ' Sets the outer size to Label3's right and bottom edges. With Label3 at (12,70) and 52x19
-        ' that gives 64x89, growing with the release notes.
-        Me.Width = Label3.Width + Label3.Left
-        Me.Height = Label3.Height + Label3.Location.Y
+        ' Fits the client area to Label3 with the designer's margins and the buttons' row below it.
+        ' With Label3 at (12,70) and 52x19 that gives the designed 290x189, growing with the release notes.
+        Me.ClientSize = New Size(Math.Max(290, Label3.Width + Label3.Left * 2), Label3.Height + Label3.Location.Y + 100)
     End Sub
 
     Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click

@@ -35,6 +35,7 @@ Module Module1
 
                 My.Computer.Network.DownloadFile(File_lastVersionDescription, tempFile)
                 Dim str_lastVerDes() As String = FileIO.FileSystem.ReadAllText(tempFile, System.Text.Encoding.Default).Split(vbLf)
+                FileIO.FileSystem.DeleteFile(tempFile)
                 If str_lastVerDes(0) <> "" Then
                     lastVersion = New Version(str_lastVerDes(0))
                     For i As Integer = 1 To str_lastVerDes.Count - 1

@@ -53,6 +53,7 @@ Module Module_INI
             End If
 
             success& = WritePrivateProfileString(Section, Param, Obj, PathToIni)
+            If success& = 0 Then Return ""
             Return 1
 
         Catch ex As Exception

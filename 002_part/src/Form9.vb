@@ -18,6 +18,7 @@ Public Class Form9
                 Try
                     TransitInfo.Load(TransitInfo_file)
                 Catch ex As Exception
+                    ErrorLogWrite(ex)
                 End Try
                 Dim OperationAct As String
                 Dim OperationActDate As String
@@ -32,7 +33,7 @@ Public Class Form9
                     Next
                 Next
                 SetStateOperationsButtons(False)
-                SetStatus(OperationAct & " " & CDate(OperationActDate).ToLongDateString & " " & CDate(OperationActDate).ToLongTimeString)
+                If OperationActDate <> "" Then SetStatus(OperationAct & " " & CDate(OperationActDate).ToLongDateString & " " & CDate(OperationActDate).ToLongTimeString)
             End If
             WaitAnswerWayBillAct_GUID_txt = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & ".txt"
             WaitAnswer_Operation_file = TTN_FolderRSA & "WaitAnswer_" & FileIO.FileSystem.GetName(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4)) & "_Operation.txt"
@@ -251,7 +252,7 @@ Public Class Form9
                     item.SubItems.Add(Name)
                     item.SubItems.Add(Replace(Quantity, ".", ","))
                     item.SubItems.Add(Price & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol)
-                    item.SubItems.Add(CDbl(Replace(Quantity, ".", ",")) * CDbl(Replace(Price, ".", ",")) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol)
+                    item.SubItems.Add(Double.Parse(Quantity, Globalization.CultureInfo.InvariantCulture) * Double.Parse(Price, Globalization.CultureInfo.InvariantCulture) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol)
                     item.SubItems.Add(Capacity)
                     item.SubItems.Add(AlcVolume)
                     item.SubItems.Add(AlcCode)
@@ -546,7 +547,11 @@ Public Class Form9
                 End If
             Catch ex As System.SystemException
                 ErrorLogWrite(ex)
+                ' The timer waits while the box is up, so that no second box opens over it.
+                Dim Polling As Boolean = TmrAnswer.Enabled
+                TmrAnswer.Stop()
                 MsgBox("" & ex.Message, MsgBoxStyle.Critical, "Ошибка!")
+                TmrAnswer.Enabled = Polling
             End Try
         End If
     End Sub
@@ -708,11 +713,13 @@ ByVal e As ColumnClickEventArgs) Handles LV.ColumnClick
             wb.SaveAs(FileName)
         Catch ex As Exception
             ErrorLogWrite(ex)
+            Throw
+        Finally
+            excel.Workbooks.Close()
+            excel.quit()
+            excel.DisplayAlerts = 1
+            excel = Nothing
         End Try
-        excel.Workbooks.Close()
-        excel.quit()
-        excel.DisplayAlerts = 1
-        excel = Nothing
 
     End Sub
     Public Sub saveMarksExcelFile(ByVal FileName As String)
@@ -748,11 +755,13 @@ ByVal e As ColumnClickEventArgs) Handles LV.ColumnClick
         Catch ex As Exception
             ErrorLogWrite(ex)
             SetStatus("")
+            Throw
+        Finally
+            excel.Workbooks.Close()
+            excel.quit()
+            excel.DisplayAlerts = 1
+            excel = Nothing
         End Try
-        excel.Workbooks.Close()
-        excel.quit()
-        excel.DisplayAlerts = 1
-        excel = Nothing
 
     End Sub
 
@@ -795,8 +804,10 @@ ByVal e As ColumnClickEventArgs) Handles LV.ColumnClick
         Catch ex As Exception
             ErrorLogWrite(ex)
             SetStatus("")
+            Throw
+        Finally
+            Document.close(True)
         End Try
-        Document.close(True)
     End Sub
 
     Private Sub MicrosoftOfficeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles MicrosoftOfficeToolStripMenuItem.Click

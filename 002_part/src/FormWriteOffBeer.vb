@@ -454,16 +454,15 @@ Public Class FormWriteOffBeer
                         np.AppendChild(np_Quantity)
 
                         Dim np_SumSale As Xml.XmlNode = XmlB.CreateNode(Xml.XmlNodeType.Element, np.Prefix, "SumSale", np.NamespaceURI)
-                        ' Dots become commas because Double.TryParse uses the current culture,
-                        ' which these strings assume has a comma decimal separator. The product is
-                        ' turned back to a dot, e.g. "2.0000" × "85.5" gives 171, written as
-                        ' "171".
-                        Dim quantityStr As String = LV.CheckedItems.Item(i).SubItems(4).Text.Replace(".", ",")
-                        Dim priceStr As String = LV.CheckedItems.Item(i).SubItems(6).Text.Replace(".", ",")
+                        ' The cells hold dot decimals (the editor turns a comma into a dot), read
+                        ' and written whatever the regional settings: "2.0000" × "85.5" gives 171,
+                        ' written as "171".
+                        Dim quantityStr As String = LV.CheckedItems.Item(i).SubItems(4).Text
+                        Dim priceStr As String = LV.CheckedItems.Item(i).SubItems(6).Text
                         Dim quantity As Double
                         Dim price As Double
-                        If Double.TryParse(quantityStr, quantity) AndAlso Double.TryParse(priceStr, price) Then
-                            np_SumSale.InnerText = (quantity * price).ToString.Replace(",", ".")
+                        If Double.TryParse(quantityStr, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, quantity) AndAlso Double.TryParse(priceStr, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, price) Then
+                            np_SumSale.InnerText = (quantity * price).ToString(Globalization.CultureInfo.InvariantCulture)
                             np.AppendChild(np_SumSale)
                         Else
                             MessageBox.Show("Ошибка преобразования количества и/или цены продажи в число")
@@ -593,13 +592,19 @@ Public Class FormWriteOffBeer
                     MsgBox(AllResultString)
                     WaitAnswerGUID_Off = ""
                     Button1.Enabled = True
+                    If DefTextButton1 <> "" Then Me.Button1.Text = DefTextButton1
+                    Me.Button1.ForeColor = Color.Black
                     If FileIO.FileSystem.FileExists(GlobalRSAFolder & "\WaitOff.txt") Then
                         FileIO.FileSystem.DeleteFile(GlobalRSAFolder & "\WaitOff.txt")
                     End If
                 End If
             Catch exception As SystemException
                 ErrorLogWrite(exception)
+                ' The timer waits while the box is up, so that no second box opens over it.
+                Dim Polling As Boolean = TmrAnswer.Enabled
+                TmrAnswer.Stop()
                 MsgBox(exception.Message, MsgBoxStyle.Critical, "Ошибка!")
+                TmrAnswer.Enabled = Polling
             End Try
         End If
     End Sub

@@ -39,7 +39,7 @@ Module Module_EGAIS
     Public Function GetWayBill_Summ(ByVal File As String) As Double
         Dim Summ As Double = 0
         For Each Position As XmlElement In LoadXml(File).SelectNodes("//*[local-name()='Position']")
-            Summ += CDbl(Replace(FirstByLocalName(Position, "Quantity").InnerText, ".", ",")) * CDbl(Replace(FirstByLocalName(Position, "Price").InnerText, ".", ","))
+            Summ += Double.Parse(FirstByLocalName(Position, "Quantity").InnerText, Globalization.CultureInfo.InvariantCulture) * Double.Parse(FirstByLocalName(Position, "Price").InnerText, Globalization.CultureInfo.InvariantCulture)
         Next
         Return Math.Round(Summ, 2)
     End Function

@@ -6,7 +6,7 @@ Public Class Form1
         FirstRun = False
         currentVersion = GetCurrentVersion("ЕГАИС.exe")
         CheckUpdate()
-        Me.Text = "Бесплатная программа для работы с УТМ ЕГАИС"
+        Me.Text = ProgrammName
 
         ReadSettingsIni()
         ' An empty Quiet means no snooze has been stored.
@@ -20,9 +20,9 @@ Public Class Form1
                 ' If either version is Nothing, there is nothing to show and the form closes.
                 If currentVersion IsNot Nothing And lastVersion IsNot Nothing Then
                     With NotifyIcon1
-                        .Text = "Бесплатная программа для работы с УТМ ЕГАИС"
+                        .Text = ProgrammName
                         .BalloonTipIcon = ToolTipIcon.Info
-                        .BalloonTipTitle = "Бесплатная программа для работы с УТМ ЕГАИС"
+                        .BalloonTipTitle = ProgrammName
                         .BalloonTipText = "Вышло новое обновление программы: " & lastVersion.ToString & vbNewLine & "Нажмите здесь перехода на страницу проекта"
                         .Icon = Me.Icon
                         ' The icon stays hidden until the check below finds a newer release.
@@ -47,9 +47,9 @@ Public Class Form1
         Else
             If currentVersion IsNot Nothing And lastVersion IsNot Nothing Then
                 With NotifyIcon1
-                    .Text = "Бесплатная программа для работы с УТМ ЕГАИС"
+                    .Text = ProgrammName
                     .BalloonTipIcon = ToolTipIcon.Info
-                    .BalloonTipTitle = "Бесплатная программа для работы с УТМ ЕГАИС"
+                    .BalloonTipTitle = ProgrammName
                     .BalloonTipText = "Вышло новое обновление программы: " & lastVersion.ToString & vbNewLine & "Нажмите здесь перехода на страницу проекта"
                     .Icon = Me.Icon
                     .Visible = False

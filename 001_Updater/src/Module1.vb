@@ -28,8 +28,8 @@ Module Module1
 
     Public Sub CheckUpdate()
         Try
-            Dim t = My.Computer.Network.IsAvailable AndAlso My.Computer.Network.Ping(SiteAdress, 10000)
-            If t = True Then
+            Dim SiteAvailable = My.Computer.Network.IsAvailable AndAlso My.Computer.Network.Ping(SiteAdress, 10000)
+            If SiteAvailable = True Then
                 Dim tempFile = FileIO.FileSystem.GetTempFileName
                 If FileIO.FileSystem.FileExists(tempFile) Then FileIO.FileSystem.DeleteFile(tempFile)
 

@@ -11,7 +11,7 @@ Public Class Form9
     Dim TTN_ID As String = ""
     Private Sub Form9_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
-            Me.Text = "Накладная " & GetWayBill_Name(LoadedTTNForAdvancedView) & " от " & GetWayBill_Provider(LoadedTTNForAdvancedView) & " (" & Date.Parse(GetWayBill_Date(LoadedTTNForAdvancedView)).ToLongDateString & ") на сумму " & GetWayBill_Summ(LoadedTTNForAdvancedView) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol.ToString
+            Me.Text = "Накладная " & GetWayBill_Name(LoadedTTNForAdvancedView) & " от " & GetWayBill_Provider(LoadedTTNForAdvancedView) & " (" & Date.Parse(GetWayBill_Date(LoadedTTNForAdvancedView)).ToLongDateString & ") на сумму " & GetWayBill_Summ(LoadedTTNForAdvancedView) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
             Dim TransitInfo_file As String = Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-TransitInfo.xml"
             If FileIO.FileSystem.FileExists(TransitInfo_file) Then
                 Dim TransitInfo = New System.Xml.XmlDocument
@@ -62,9 +62,9 @@ Public Class Form9
     Private Sub SetStatus(Optional msg As String = "")
         Try
             If msg <> "" Then
-                Me.Text = "Накладная " & GetWayBill_Name(LoadedTTNForAdvancedView) & " от " & GetWayBill_Provider(LoadedTTNForAdvancedView) & " (" & Date.Parse(GetWayBill_Date(LoadedTTNForAdvancedView)).ToLongDateString & ") на сумму " & GetWayBill_Summ(LoadedTTNForAdvancedView) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol.ToString & "  -  " & msg
+                Me.Text = "Накладная " & GetWayBill_Name(LoadedTTNForAdvancedView) & " от " & GetWayBill_Provider(LoadedTTNForAdvancedView) & " (" & Date.Parse(GetWayBill_Date(LoadedTTNForAdvancedView)).ToLongDateString & ") на сумму " & GetWayBill_Summ(LoadedTTNForAdvancedView) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol & "  -  " & msg
             Else
-                Me.Text = "Накладная " & GetWayBill_Name(LoadedTTNForAdvancedView) & " от " & GetWayBill_Provider(LoadedTTNForAdvancedView) & " (" & Date.Parse(GetWayBill_Date(LoadedTTNForAdvancedView)).ToLongDateString & ") на сумму " & GetWayBill_Summ(LoadedTTNForAdvancedView) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol.ToString
+                Me.Text = "Накладная " & GetWayBill_Name(LoadedTTNForAdvancedView) & " от " & GetWayBill_Provider(LoadedTTNForAdvancedView) & " (" & Date.Parse(GetWayBill_Date(LoadedTTNForAdvancedView)).ToLongDateString & ") на сумму " & GetWayBill_Summ(LoadedTTNForAdvancedView) & " " & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
             End If
         Catch ex As System.Exception
             ErrorLogWrite(ex)
@@ -290,8 +290,8 @@ Public Class Form9
             .GridLines = True
             .ShowGroups = True
             .FullRowSelect = True
-            Dim header As ColumnHeader = .Columns.Add("Номер порядковый")
-            Dim header1 As ColumnHeader = .Columns.Add("Марка", 1000)
+            .Columns.Add("Номер порядковый")
+            .Columns.Add("Марка", 1000)
         End With
         Dim AmcList As Dictionary(Of String, List(Of String)) = GetAmcListFromWaybill(LoadedTTNForAdvancedView)
         Dim i As Integer
@@ -322,28 +322,28 @@ Public Class Form9
                 Style = vbYesNo + vbInformation
                 If MsgBox("Вы действительно хотите ПРИНЯТЬ накладную?", Style, "Внимание") = MsgBoxResult.Yes Then
                     SetStatus("Обработка запроса...")
-                    Dim WaybillAccept As String = ""
+                    Dim WaybillAnswer As String = ""
                     Dim Version As String = GetWayBill_Version(LoadedTTNForAdvancedView)
                     If Version = "WayBill" Then
-                        WaybillAccept = WayBillAct(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAnswer = WayBillAct(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
                     If Version = "WayBill_v2" Then
-                        WaybillAccept = WayBillAct_v2(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAnswer = WayBillAct_v2(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
                     If Version = "WayBill_v3" Then
-                        WaybillAccept = WayBillAct_v3(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAnswer = WayBillAct_v3(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
                     If Version = "WayBill_v4" Then
-                        WaybillAccept = WayBillAct_v4(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
+                        WaybillAnswer = WayBillAct_v4(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), True)
                     End If
-                    If WaybillAccept = "" Or Mid(WaybillAccept, 1, 5) = "error" Then
-                        MsgBox(WaybillAccept)
+                    If WaybillAnswer = "" Or Mid(WaybillAnswer, 1, 5) = "error" Then
+                        MsgBox(WaybillAnswer)
                         SetStateOperationsButtons(True)
                         ButtonNoWait.Enabled = False
                         TmrAnswer.Stop()
                         SetStatus("")
                     Else
-                        WaitAnswer_GUID = WaybillAccept
+                        WaitAnswer_GUID = WaybillAnswer
                         If FileIO.FileSystem.DirectoryExists(TTN_FolderRSA) = False Then FileIO.FileSystem.CreateDirectory(TTN_FolderRSA)
                         FileIO.FileSystem.WriteAllText(WaitAnswerWayBillAct_GUID_txt, WaitAnswer_GUID, False)
                         FileIO.FileSystem.WriteAllText(WaitAnswer_Operation_file, "Принята", False)
@@ -550,7 +550,7 @@ Public Class Form9
                 ' The timer waits while the box is up, so that no second box opens over it.
                 Dim Polling As Boolean = TmrAnswer.Enabled
                 TmrAnswer.Stop()
-                MsgBox("" & ex.Message, MsgBoxStyle.Critical, "Ошибка!")
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Ошибка!")
                 TmrAnswer.Enabled = Polling
             End Try
         End If
@@ -562,27 +562,27 @@ Public Class Form9
                 Style = vbYesNo + vbInformation
                 If MsgBox("Вы действительно хотите ОТКАЗАТЬСЯ от накладной?", Style, "Внимание") = MsgBoxResult.Yes Then
                     SetStatus("Обработка запроса...")
-                    Dim WaybillAccept As String = ""
+                    Dim WaybillAnswer As String = ""
                     Dim Version As String = GetWayBill_Version(LoadedTTNForAdvancedView)
                     If Version = "WayBill" Then
-                        WaybillAccept = WayBillAct(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAnswer = WayBillAct(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
                     If Version = "WayBill_v2" Then
-                        WaybillAccept = WayBillAct_v2(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAnswer = WayBillAct_v2(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
                     If Version = "WayBill_v3" Then
-                        WaybillAccept = WayBillAct_v3(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAnswer = WayBillAct_v3(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
                     If Version = "WayBill_v4" Then
-                        WaybillAccept = WayBillAct_v4(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
+                        WaybillAnswer = WayBillAct_v4(LocalHost, GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId"), False)
                     End If
-                    If WaybillAccept = "" Or Mid(WaybillAccept, 1, 5) = "error" Then
-                        MsgBox("Отправка акта не удалась: " & WaybillAccept)
+                    If WaybillAnswer = "" Or Mid(WaybillAnswer, 1, 5) = "error" Then
+                        MsgBox("Отправка акта не удалась: " & WaybillAnswer)
                         SetStateOperationsButtons(True)
                         TmrAnswer.Stop()
                         SetStatus("")
                     Else
-                        WaitAnswer_GUID = WaybillAccept
+                        WaitAnswer_GUID = WaybillAnswer
                         If FileIO.FileSystem.DirectoryExists(TTN_FolderRSA) = False Then FileIO.FileSystem.CreateDirectory(TTN_FolderRSA)
                         FileIO.FileSystem.WriteAllText(WaitAnswerWayBillAct_GUID_txt, WaitAnswer_GUID, False)
                         FileIO.FileSystem.WriteAllText(WaitAnswer_Operation_file, "Отказана", False)
@@ -590,7 +590,6 @@ Public Class Form9
 
                         SetStateOperationsButtons(False)
                         ButtonNoWait.Enabled = True
-                        TmrAnswer.Start()
                         TmrAnswer.Start()
                         SetStatus("Ожидание акта отказа накладной...")
 
@@ -603,7 +602,7 @@ Public Class Form9
             MessageBox.Show("В режиме ""Оффлайн"" запросы невозможны. Перезапустите программу и подключитесь к УТМ в режиме ""Онлайн""", "Внимание!", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
-    Private Sub Button4_Click(sender As Object, e As EventArgs) Handles ButtonRepeal.Click 'ОТМЕНА ПРОВЕДЕНИЯ
+    Private Sub ButtonRepeal_Click(sender As Object, e As EventArgs) Handles ButtonRepeal.Click 'ОТМЕНА ПРОВЕДЕНИЯ
         If OfflineMode = False Then
             Try
                 Dim Style As MsgBoxStyle
@@ -612,14 +611,14 @@ Public Class Form9
                 If MsgBox("Вы действительно хотите ОТМЕНИТЬ ПРОВЕДЕНИЕ накладной?", Style, "Внимание!") = MsgBoxResult.Yes Then
                     SetStatus("Обработка запроса...")
                     Dim TTN_ID = GetAtrib_Single(Strings.Left(LoadedTTNForAdvancedView, LoadedTTNForAdvancedView.Length - 4) & "-FormBRegInfo.xml", "wbr:WBRegId")
-                    Dim WaybillAccept As String = RequestRepealWB(LocalHost, TTN_ID)
-                    If WaybillAccept = "" Or Mid(WaybillAccept, 1, 5) = "error" Then
+                    Dim WaybillAnswer As String = RequestRepealWB(LocalHost, TTN_ID)
+                    If WaybillAnswer = "" Or Mid(WaybillAnswer, 1, 5) = "error" Then
                         TmrAnswer.Stop()
-                        MsgBox("Отправка акта не удалась: " & WaybillAccept)
+                        MsgBox("Отправка акта не удалась: " & WaybillAnswer)
                         ButtonRepeal.Enabled = True
                         SetStatus("")
                     Else
-                        WaitAnswer_GUID = WaybillAccept
+                        WaitAnswer_GUID = WaybillAnswer
                         If FileIO.FileSystem.DirectoryExists(TTN_FolderRSA) = False Then FileIO.FileSystem.CreateDirectory(TTN_FolderRSA)
                         FileIO.FileSystem.WriteAllText(WaitAnswerWayBillAct_GUID_txt, WaitAnswer_GUID, False)
                         ButtonRepeal.Enabled = False

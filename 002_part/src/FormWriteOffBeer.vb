@@ -208,7 +208,7 @@ Public Class FormWriteOffBeer
     ''' </summary>
     Function ActWriteOff(url) As String
         Try
-            Dim AnswerUrlNum As String = ""
+            Dim NewActNumber As String = ""
             Dim XmlB As New Xml.XmlDocument
             Dim Xml_file As String = "templates\ActWriteOff_v3_beer.xml"
             Dim SendingXmlFilePath As String = "request_files\ActWriteOff_v3_beer.xml"
@@ -223,20 +223,20 @@ Public Class FormWriteOffBeer
                 If FileIO.FileSystem.FileExists(GlobalRSAFolder & "\ActWriteOff_From.xml") Then
                     RSA_Xml.Load(GlobalRSAFolder & "\ActWriteOff_From.xml")
                     For Each Count As Xml.XmlElement In RSA_Xml.GetElementsByTagName("OffCount")
-                        AnswerUrlNum = Count.FirstChild.Value + 1
-                        Count.FirstChild.Value = AnswerUrlNum
+                        NewActNumber = Count.FirstChild.Value + 1
+                        Count.FirstChild.Value = NewActNumber
                     Next
                     RSA_Xml.Save(GlobalRSAFolder & "\ActWriteOff_From.xml")
-                    ActNumber.FirstChild.Value = AnswerUrlNum
+                    ActNumber.FirstChild.Value = NewActNumber
                 Else
                     FileIO.FileSystem.WriteAllText(GlobalRSAFolder & "\ActWriteOff_From.xml", "<?xml version=""1.0"" encoding=""UTF-8"" standalone=""no""?><OffCount>0</OffCount>", False)
                     RSA_Xml.Load(GlobalRSAFolder & "\ActWriteOff_From.xml")
                     For Each Count As Xml.XmlElement In RSA_Xml.GetElementsByTagName("OffCount")
-                        AnswerUrlNum = Count.FirstChild.Value + 1
-                        Count.FirstChild.Value = AnswerUrlNum
+                        NewActNumber = Count.FirstChild.Value + 1
+                        Count.FirstChild.Value = NewActNumber
                     Next
                     RSA_Xml.Save(GlobalRSAFolder & "\ActWriteOff_From.xml")
-                    ActNumber.FirstChild.Value = AnswerUrlNum
+                    ActNumber.FirstChild.Value = NewActNumber
                 End If
             Next
 
@@ -287,16 +287,16 @@ Public Class FormWriteOffBeer
             Dim MarkCodeInfos As Xml.XmlNodeList = XmlB.GetElementsByTagName("MarkCodeInfo")
 
             For Each MarkCodeInfo As Xml.XmlElement In MarkCodeInfos
-                Dim xmlCount As Xml.XmlElement = MarkCodeInfo.FirstChild
+                Dim xmlMark As Xml.XmlElement = MarkCodeInfo.FirstChild
                 MarkCodeInfo.RemoveAll()
                 For q = 0 To LV.CheckedItems.Count - 1
                     ' The template's first child serves only as the name pattern. Each new element
                     ' goes in the CommonV3 namespace under prefix ce.
-                    Dim xmlcount_new As Xml.XmlElement = XmlB.CreateElement("ce", xmlCount.LocalName, "http://fsrar.ru/WEGAIS/CommonV3")
+                    Dim xmlMark_new As Xml.XmlElement = XmlB.CreateElement("ce", xmlMark.LocalName, "http://fsrar.ru/WEGAIS/CommonV3")
 
-                    xmlcount_new.InnerText = LV.CheckedItems.Item(q).SubItems(1).Text
+                    xmlMark_new.InnerText = LV.CheckedItems.Item(q).SubItems(1).Text
 
-                    MarkCodeInfo.AppendChild(xmlcount_new)
+                    MarkCodeInfo.AppendChild(xmlMark_new)
                 Next
 
                 ' Only the first MarkCodeInfo is rebuilt.
@@ -330,8 +330,7 @@ Public Class FormWriteOffBeer
 
             SetStatus()
             If OfflineMode = False Then
-                Dim tmpAnswerUrl = RequestUTM(url & "/opt/in/ActWriteOff_v3", SendingXmlFilePath)
-                AnswerXml.LoadXml(tmpAnswerUrl)
+                AnswerXml.LoadXml(RequestUTM(url & "/opt/in/ActWriteOff_v3", SendingXmlFilePath))
                 For Each url_t As Xml.XmlElement In AnswerXml.GetElementsByTagName("url")
                     AnswerUrl = url_t.FirstChild.Value
                 Next
@@ -357,7 +356,7 @@ Public Class FormWriteOffBeer
     ''' </summary>
     Function ActWriteOffWithPrice(url) As String
         Try
-            Dim AnswerUrlNum As String = ""
+            Dim NewActNumber As String = ""
             Dim XmlB As New Xml.XmlDocument
             Dim Xml_file As String = "templates\ActWriteOff_v3_beer.xml"
             Dim SendingXmlFilePath As String = "request_files\ActWriteOff_v3_beer.xml"
@@ -378,20 +377,20 @@ Public Class FormWriteOffBeer
                     For Each Count As Xml.XmlElement In RSA_Xml.GetElementsByTagName("OffCount")
                         ' The text node is a String, so + 1 goes through VB numeric conversion:
                         ' "41" + 1 gives 42, stored back as "42".
-                        AnswerUrlNum = Count.FirstChild.Value + 1
-                        Count.FirstChild.Value = AnswerUrlNum
+                        NewActNumber = Count.FirstChild.Value + 1
+                        Count.FirstChild.Value = NewActNumber
                     Next
                     RSA_Xml.Save(GlobalRSAFolder & "\ActWriteOff_From.xml")
-                    ActNumber.FirstChild.Value = AnswerUrlNum
+                    ActNumber.FirstChild.Value = NewActNumber
                 Else
                     FileIO.FileSystem.WriteAllText(GlobalRSAFolder & "\ActWriteOff_From.xml", "<?xml version=""1.0"" encoding=""UTF-8"" standalone=""no""?><OffCount>0</OffCount>", False)
                     RSA_Xml.Load(GlobalRSAFolder & "\ActWriteOff_From.xml")
                     For Each Count As Xml.XmlElement In RSA_Xml.GetElementsByTagName("OffCount")
-                        AnswerUrlNum = Count.FirstChild.Value + 1
-                        Count.FirstChild.Value = AnswerUrlNum
+                        NewActNumber = Count.FirstChild.Value + 1
+                        Count.FirstChild.Value = NewActNumber
                     Next
                     RSA_Xml.Save(GlobalRSAFolder & "\ActWriteOff_From.xml")
-                    ActNumber.FirstChild.Value = AnswerUrlNum
+                    ActNumber.FirstChild.Value = NewActNumber
                 End If
             Next
 
@@ -440,10 +439,9 @@ Public Class FormWriteOffBeer
             ' keep Content's prefix and namespace.
             For Each Content As Xml.XmlNode In XmlB.GetElementsByTagName("Content")
                 If Content.Name = "Content" Then
-                    Dim p As Xml.XmlNode = Content
-                    p.RemoveAll()
+                    Content.RemoveAll()
                     For i = 0 To LV.CheckedItems.Count - 1
-                        Dim np As Xml.XmlNode = XmlB.CreateNode(Xml.XmlNodeType.Element, p.Prefix, "Position", p.NamespaceURI)
+                        Dim np As Xml.XmlNode = XmlB.CreateNode(Xml.XmlNodeType.Element, Content.Prefix, "Position", Content.NamespaceURI)
 
                         Dim np_Identity As Xml.XmlNode = XmlB.CreateNode(Xml.XmlNodeType.Element, np.Prefix, "Identity", np.NamespaceURI)
                         np_Identity.InnerText = (i + 1)
@@ -479,7 +477,7 @@ Public Class FormWriteOffBeer
                         np_InformF1F2.AppendChild(np_InformF2)
                         np.AppendChild(np_InformF1F2)
 
-                        p.AppendChild(np)
+                        Content.AppendChild(np)
                     Next
                 End If
             Next
@@ -516,8 +514,7 @@ Public Class FormWriteOffBeer
             SetStatus()
             ' In offline mode the act is built and archived but not sent, and Nothing is returned.
             If OfflineMode = False Then
-                Dim tmpAnswerUrl = RequestUTM(url & "/opt/in/ActWriteOff_v3", SendingXmlFilePath)
-                AnswerXml.LoadXml(tmpAnswerUrl)
+                AnswerXml.LoadXml(RequestUTM(url & "/opt/in/ActWriteOff_v3", SendingXmlFilePath))
                 ' With several url elements the last one wins. Error text is used only when no url
                 ' was found.
                 For Each url_t As Xml.XmlElement In AnswerXml.GetElementsByTagName("url")
@@ -554,20 +551,19 @@ Public Class FormWriteOffBeer
     ''' </summary>
     Private Sub TmrAnswer_Tick(sender As Object, e As EventArgs) Handles TmrAnswer.Tick
         If OfflineMode = False Then
-            Dim Xml_Arch As New Xml.XmlDocument
+            Dim OptOut As New Xml.XmlDocument
             Dim IsAllAnswersDone As Boolean = False
             Dim AllResultString As String = ""
             Dim CommentsString As String = ""
             Dim OperationCommentString As String = ""
             Try
-                Xml_Arch.Load(LocalHost & "/opt/out")
-                Dim url As Xml.XmlNodeList = Xml_Arch.GetElementsByTagName("url")
+                OptOut.Load(LocalHost & "/opt/out")
+                Dim url As Xml.XmlNodeList = OptOut.GetElementsByTagName("url")
                 For i = 0 To url.Count - 1
                     If url.Item(i).Attributes.Count = 1 Then
                         If url.Item(i).Attributes.Item(0).Name = "replyId" Then
                             If url.Item(i).Attributes.Item(0).Value = WaitAnswerGUID_Off Then
                                 IsAllAnswersDone = True
-                                Dim url_AnswerXml As New Xml.XmlDocument
                                 If Get_XMLType(url.Item(i).InnerText) = "ns:Ticket" Then
                                     CommentsString = GetAtrib_Single(url.Item(i).InnerText, "tc:Comments")
                                     OperationCommentString = GetAtrib_Single(url.Item(i).InnerText, "tc:OperationComment")
